@@ -189,7 +189,11 @@ Public Class Form1
             tweetStr = tweetStr.Replace("★付与したいURL★", strTweetURL)
             tweetStr = tweetStr.Replace("★付与したいハッシュタグ★", strTweetHash)
 
-            System.Diagnostics.Process.Start(tweetStr)
+            If Environment.OSVersion.Platform = PlatformID.Unix Then
+                System.Diagnostics.Process.Start("xdg-open", tweetStr)
+            Else
+                System.Diagnostics.Process.Start(tweetStr)
+            End If
 
             ' Empty the file after opening the composer, or the next tick would post the same
             ' message again.
