@@ -47,15 +47,26 @@ Public Class TwitterToolTests
         Return New FileInfo(messageFile).Length = 0
     End Function
 
+    ' The stand-in game runs and the old message is gone.
+    Private Function StartedUp() As Boolean
+        Return Process.GetProcessesByName("Game").Length > 0 AndAlso MessageFileIsEmpty()
+    End Function
+
+    Private Shared Sub EndTheGame()
+        For Each game In Process.GetProcessesByName("Game")
+            game.Kill()
+        Next
+    End Sub
+
     <Fact>
     Public Sub StartUpStartsTheGameAndEmptiesTheOldMessage()
-        Assert.True(WaitFor(Function() Process.GetProcessesByName("Game").Length > 0 AndAlso MessageFileIsEmpty()))
+        Assert.True(WaitFor(Function() StartedUp()))
         Assert.False(tool.HasExited)
     End Sub
 
     <Fact>
     Public Sub MessagesOpenTheComposerAndTheToolEndsWithTheGame()
-        Assert.True(WaitFor(Function() Process.GetProcessesByName("Game").Length > 0 AndAlso MessageFileIsEmpty()))
+        Assert.True(WaitFor(Function() StartedUp()))
 
         File.WriteAllText(messageFile, "勝利&喜び #1" & vbCrLf & "https://example.com/?a=1&b=2" & vbCrLf & "ゲーム" & vbCrLf & "後の行" & vbCrLf, sjis)
         Assert.True(WaitFor(Function() Opened().Length = 1 AndAlso MessageFileIsEmpty()))
@@ -66,16 +77,12 @@ Public Class TwitterToolTests
         Assert.True(WaitFor(Function() Opened().Length = 2 AndAlso MessageFileIsEmpty()))
         Assert.Equal("https://twitter.com/intent/tweet?text=%E4%B8%80%E8%A1%8C%E3%81%A0%E3%81%91&url=&hashtags=", Opened()(1))
 
-        For Each game In Process.GetProcessesByName("Game")
-            game.Kill()
-        Next
+        EndTheGame()
         Assert.True(tool.WaitForExit(10000))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        For Each game In Process.GetProcessesByName("Game")
-            game.Kill()
-        Next
+        EndTheGame()
         If Not tool.HasExited Then tool.Kill()
         tool.WaitForExit()
         Directory.Delete(folder, True)
