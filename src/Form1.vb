@@ -135,73 +135,79 @@ Public Class Form1
             Me.Close()
         End If
 
-        '　読み込み
-        Dim sr As New StreamReader(targetText, System.Text.Encoding.GetEncoding("shift_jis"))
-        Dim sw As StreamWriter
-        Dim fileText As String = sr.ReadToEnd()
-        sr.Close()
+        Try
+            '　読み込み
+            Dim sr As New StreamReader(targetText, System.Text.Encoding.GetEncoding("shift_jis"))
+            Dim sw As StreamWriter
+            Dim fileText As String = sr.ReadToEnd()
+            sr.Close()
 
-        If fileText <> "" Then
+            If fileText <> "" Then
 
-            strOneLine = ""
+                strOneLine = ""
 
-            Dim strAry As New System.Collections.ArrayList
+                Dim strAry As New System.Collections.ArrayList
 
-            Using sr2 As New System.IO.StreamReader(targetText, System.Text.Encoding.GetEncoding("Shift_JIS"))
+                Using sr2 As New System.IO.StreamReader(targetText, System.Text.Encoding.GetEncoding("Shift_JIS"))
 
-                strOneLine = sr2.ReadLine()
-
-                '１行ずつデータを読み込む
-                While strOneLine IsNot Nothing
-                    strAry.Add(strOneLine)
                     strOneLine = sr2.ReadLine()
-                End While
 
-            End Using
+                    '１行ずつデータを読み込む
+                    While strOneLine IsNot Nothing
+                        strAry.Add(strOneLine)
+                        strOneLine = sr2.ReadLine()
+                    End While
 
-            '配列からデータ分解
+                End Using
 
-            Dim strTweetText As String = ""
-            Dim strTweetURL As String = ""
-            Dim strTweetHash As String = ""
+                '配列からデータ分解
 
-            ' A missing line makes the index throw, and that part is left empty. With a one-line
-            ' file only the text is filled in. Lines after the third are ignored.
-            Try
-                ' Escape each part before it goes into the URL, so that "&" or "#" in a message
-                ' cannot split the query. For example, "A&B" becomes "A%26B".
-                strTweetText = System.Uri.EscapeDataString(strAry(0))
-            Catch ex As Exception
-            End Try
-            Try
-                strTweetURL = System.Uri.EscapeDataString(strAry(1))
-            Catch ex As Exception
-            End Try
-            Try
-                strTweetHash = System.Uri.EscapeDataString(strAry(2))
-            Catch ex As Exception
-            End Try
+                Dim strTweetText As String = ""
+                Dim strTweetURL As String = ""
+                Dim strTweetHash As String = ""
+
+                ' A missing line makes the index throw, and that part is left empty. With a one-line
+                ' file only the text is filled in. Lines after the third are ignored.
+                Try
+                    ' Escape each part before it goes into the URL, so that "&" or "#" in a message
+                    ' cannot split the query. For example, "A&B" becomes "A%26B".
+                    strTweetText = System.Uri.EscapeDataString(strAry(0))
+                Catch ex As Exception
+                End Try
+                Try
+                    strTweetURL = System.Uri.EscapeDataString(strAry(1))
+                Catch ex As Exception
+                End Try
+                Try
+                    strTweetHash = System.Uri.EscapeDataString(strAry(2))
+                Catch ex As Exception
+                End Try
 
 
-            Dim tweetStr As String = "https://twitter.com/intent/tweet?text=★ツイートの内容★&url=★付与したいURL★&hashtags=★付与したいハッシュタグ★"
+                Dim tweetStr As String = "https://twitter.com/intent/tweet?text=★ツイートの内容★&url=★付与したいURL★&hashtags=★付与したいハッシュタグ★"
 
-            tweetStr = tweetStr.Replace("★ツイートの内容★", strTweetText)
-            tweetStr = tweetStr.Replace("★付与したいURL★", strTweetURL)
-            tweetStr = tweetStr.Replace("★付与したいハッシュタグ★", strTweetHash)
+                tweetStr = tweetStr.Replace("★ツイートの内容★", strTweetText)
+                tweetStr = tweetStr.Replace("★付与したいURL★", strTweetURL)
+                tweetStr = tweetStr.Replace("★付与したいハッシュタグ★", strTweetHash)
 
-            If Environment.OSVersion.Platform = PlatformID.Unix Then
-                System.Diagnostics.Process.Start("xdg-open", tweetStr)
-            Else
-                System.Diagnostics.Process.Start(tweetStr)
+                If Environment.OSVersion.Platform = PlatformID.Unix Then
+                    System.Diagnostics.Process.Start("xdg-open", tweetStr)
+                Else
+                    System.Diagnostics.Process.Start(tweetStr)
+                End If
+
+                ' Empty the file after opening the composer, or the next tick would post the same
+                ' message again. A message the game wrote meanwhile is kept for the next tick.
+                If File.ReadAllText(targetText, System.Text.Encoding.GetEncoding("shift_jis")) = fileText Then
+                    sw = New StreamWriter(targetText, False, System.Text.Encoding.GetEncoding("shift_jis"))
+                    sw.Write("")
+                    sw.Close()
+                End If
+
             End If
-
-            ' Empty the file after opening the composer, or the next tick would post the same
-            ' message again.
-            sw = New StreamWriter(targetText, False, System.Text.Encoding.GetEncoding("shift_jis"))
-            sw.Write("")
-            sw.Close()
-
-        End If
+        Catch ex As IOException
+            ' The game may hold or remove the file while it writes; the next tick reads it again.
+        End Try
 
         funcFLG = 0
     End Sub

@@ -73,6 +73,9 @@ Public Class TwitterToolTests
         Assert.Equal("https://twitter.com/intent/tweet?text=%E5%8B%9D%E5%88%A9%26%E5%96%9C%E3%81%B3%20%231" &
                      "&url=https%3A%2F%2Fexample.com%2F%3Fa%3D1%26b%3D2&hashtags=%E3%82%B2%E3%83%BC%E3%83%A0", Opened()(0))
 
+        ' A tick that finds the message file gone leaves the watch running.
+        File.Delete(messageFile)
+        Thread.Sleep(2500)
         File.WriteAllText(messageFile, "一行だけ", sjis)
         Assert.True(WaitFor(Function() Opened().Length = 2 AndAlso MessageFileIsEmpty()))
         Assert.Equal("https://twitter.com/intent/tweet?text=%E4%B8%80%E8%A1%8C%E3%81%A0%E3%81%91&url=&hashtags=", Opened()(1))
