@@ -26,7 +26,6 @@ Public Class Form1
     Public Function GetIni(ByVal ApName As String, ByVal KeyName As String, _
             ByVal Defaults As String, ByVal Filename As String) As String
         Dim RetVal As Integer, Buffa As String
-        Dim strResult As String
 
         ' Iniファイルより文字列を取得
         Buffa = Space$(255)
@@ -35,9 +34,7 @@ Public Class Form1
                   Len(Buffa), Filename)
         ' Cuts the buffer at the first null that GetPrivateProfileString writes, so values longer
         ' than 254 characters come back shortened.
-        strResult = Strings.Left(Buffa, InStr(Buffa, vbNullChar) - 1)
-
-        GetIni = strResult
+        GetIni = Strings.Left(Buffa, InStr(Buffa, vbNullChar) - 1)
 
     End Function
 
